@@ -28,7 +28,6 @@ Public Class Form1
             e.Cancel = True
         Else
             Call SaveSettings()
-            Application.Exit()
         End If
     End Sub
 

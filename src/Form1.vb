@@ -68,6 +68,8 @@ Public Class Form1
                 Label3.Text = "Loading!"
                 ' Disables input while loading, since DoEvents still delivers clicks.
                 ConfigControls(False)
+                ' The form takes the focus from the disabled list, so that Escape still reaches it.
+                Me.Focus()
                 LoadFilesFromFolder(dirName2)
                 ConfigControls(True)
                 ' The UI is blocked for half a second. "Ready!" is not written after a cancel, so

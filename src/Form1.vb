@@ -170,7 +170,7 @@ Public Class Form1
                     sb.Append($"ITU G.721 ADPCM {vbNewLine}")
                 Case 80
                     sb.Append($"MPEG {vbNewLine}")
-                Case 65536
+                Case 65535
                     sb.Append($"Experimental {vbNewLine}")
             End Select
         End If
@@ -182,9 +182,9 @@ Public Class Form1
     End Sub
 
     Private Function GetChunkSize(ByVal aa() As Byte, ByVal startIndex As Integer) As String
-        ' Reads three little-endian bytes; the byte at startIndex + 3 is not read. Example: 24 08
-        ' 01 00 gives 36 + 2048 + 65536 = 67620.
-        GetChunkSize = (aa(startIndex) + (256 * aa(startIndex + 1)) + (65536 * aa(startIndex + 2))).ToString
+        ' Reads four little-endian bytes, in Long since the high byte times 16777216 overflows
+        ' Integer. Example: 24 08 01 00 gives 36 + 2048 + 65536 + 0 = 67620.
+        GetChunkSize = (aa(startIndex) + (256 * aa(startIndex + 1)) + (65536 * aa(startIndex + 2)) + (16777216L * aa(startIndex + 3))).ToString
     End Function
 
     Private Function GetShort(ByVal aa() As Byte, ByVal startIndex As Integer) As String
@@ -192,7 +192,7 @@ Public Class Form1
     End Function
 
     Private Function GetInt(ByVal aa() As Byte, ByVal startIndex As Integer) As String
-        GetInt = (aa(startIndex) + (256 * aa(startIndex + 1)) + (65536 * aa(startIndex + 2))).ToString
+        GetInt = (aa(startIndex) + (256 * aa(startIndex + 1)) + (65536 * aa(startIndex + 2)) + (16777216L * aa(startIndex + 3))).ToString
     End Function
 
     Private Sub lstFiles_MouseDoubleClick(sender As Object, e As MouseEventArgs) Handles lstFiles.MouseDoubleClick

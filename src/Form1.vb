@@ -310,6 +310,9 @@ Public Class Form1
     End Sub
 
     Private Sub LoadFilesFromFolder(ByVal folderPath As String)
+        ' A subfolder's call hands back the isBusy it found, so the load stays busy until the
+        ' outermost call ends.
+        Dim wasBusy As Boolean = isBusy
         Try
             isBusy = True
             isCancelled = False
@@ -328,7 +331,7 @@ Public Class Form1
             Next
         Catch ex As System.Exception
         Finally
-            isBusy = False
+            isBusy = wasBusy
         End Try
     End Sub
 

@@ -128,13 +128,20 @@ Public Class Form1Tests
         Assert.Equal("Ready!", form.Label3.Text)
     End Sub
 
-    ' Loads three subfolders of one file each; the given action runs at the first DoEvents of
-    ' the load.
+    ' Loads three subfolders of one file each; the given action runs at the DoEvents between the
+    ' first subfolder and the second.
     Private Sub LoadAndStopWith(action As Action)
         For i As Integer = 1 To 3
             MakeWav(Path.Combine($"d{i}", "f.wav"), 8000, 1, 0.01)
         Next
-        AddHandler form.Label3.TextChanged, Sub() If form.Label3.Text = "Loading!" Then form.BeginInvoke(action)
+        Dim posted As Boolean = False
+        AddHandler form.lstFiles.Invalidated,
+            Sub()
+                If Not posted AndAlso form.lstFiles.Items.Count = 1 Then
+                    posted = True
+                    form.BeginInvoke(action)
+                End If
+            End Sub
         Answer(DialogResult.OK)
         form.btnFromfolder.PerformClick()
         Assert.True(form.lstFiles.Items.Count < 3)

@@ -107,6 +107,8 @@ Public Class Form1
         If NR < 1 OrElse NR >= folderNames.Length Then Exit Sub
         Dim filePath As String = folderNames(NR)
         Dim bytes() As Byte = File.ReadAllBytes(filePath)
+        ' The header fields read below end at byte 35.
+        If bytes.Length < 36 Then Exit Sub
         Dim content As String = File.ReadAllText(filePath)
         Dim sb As New StringBuilder
         sb.AppendLine($"chunkID: {Mid(content, 1, 4)}")
@@ -227,8 +229,14 @@ Public Class Form1
             MessageBox.Show("Please add files.", "Add files", MessageBoxButtons.OK, MessageBoxIcon.Error)
         Else
             isBusy = True
-            StartProcessing()
-            isBusy = False
+            Try
+                StartProcessing()
+            Catch ex As System.Exception
+                MessageBox.Show(ex.Message)
+            Finally
+                isBusy = False
+                Me.Cursor = Cursors.Default
+            End Try
         End If
     End Sub
 
@@ -260,8 +268,8 @@ Public Class Form1
         Dim contentBytes() As Byte = File.ReadAllBytes(selectedFilePath)
 
         ' Plays the file when the extension matches or when the header carries the RIFF/WAVE
-        ' signature.
-        If (extension = "wav" Or extension = "wave") Or (Mid(contentText, 1, 4) = "RIFF" And ChrW(contentBytes(8)) = "W" And ChrW(contentBytes(9)) = "A" And ChrW(contentBytes(10)) = "V" And ChrW(contentBytes(11)) = "E") Then
+        ' signature. The header is only read from files of at least 12 bytes.
+        If (extension = "wav" OrElse extension = "wave") OrElse (contentBytes.Length >= 12 AndAlso Mid(contentText, 1, 4) = "RIFF" AndAlso ChrW(contentBytes(8)) = "W" AndAlso ChrW(contentBytes(9)) = "A" AndAlso ChrW(contentBytes(10)) = "V" AndAlso ChrW(contentBytes(11)) = "E") Then
             AxWindowsMediaPlayer1.Visible = True
             AxWindowsMediaPlayer1.URL = selectedFilePath
         End If

@@ -190,6 +190,26 @@ Public Class Form1Tests
     End Sub
 
     <Fact>
+    Public Sub SelectingAShortOrUnreadableFileLeavesTheListUsable()
+        Dim a As String = MakeWav("a.wav", 8000, 1, 0.1)
+        Dim tiny As String = Path.Combine(dir, "tiny")
+        File.WriteAllText(tiny, "RIFF")
+        AddFiles(a, tiny)
+        Answer(DialogResult.OK)
+        form.lstFiles.SelectedIndex = 1
+        Assert.Empty(captions)
+        Assert.Equal($"{tiny};  4", form.ToolStripStatusLabel1.Text)
+        form.Button2.PerformClick()
+        Using New FileStream(a, FileMode.Open, FileAccess.Read, FileShare.None)
+            form.lstFiles.SelectedIndex = 0
+        End Using
+        Assert.Single(captions)
+        Assert.Equal(Cursors.Default, form.Cursor)
+        form.lstFiles.SelectedIndex = 1
+        Assert.Equal($"{tiny};  4", form.ToolStripStatusLabel1.Text)
+    End Sub
+
+    <Fact>
     Public Sub SelectingWithAnEmptyListAsksForFiles()
         Answer(DialogResult.OK)
         Invoke(form, "Start")

@@ -287,10 +287,8 @@ Public Class Form1
         Try
             Dim i As Integer = lstFiles.Items.Count
             For Each fileName In TfileNames
-                ' Contains skips a path that is already listed. CInt(False) is 0 and CInt(True) is
-                ' -1, so only new paths pass.
-                Dim foundFile = folderNames.Contains(fileName)
-                If CInt(foundFile) = 0 Then
+                ' Contains skips a path that is already listed, so only new paths pass.
+                If Not folderNames.Contains(fileName) Then
                     Application.DoEvents()
                     Dim fi As New FileInfo(fileName)
                     ' Lists are 1-based: list item k maps to folderNames(k + 1) and folderNames2(k

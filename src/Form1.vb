@@ -183,18 +183,18 @@ Public Class Form1
         Form2.Show()
     End Sub
 
-    Private Function GetChunkSize(ByVal aa() As Byte, ByVal startIndex As Integer) As String
+    Private Function GetChunkSize(ByVal bytes() As Byte, ByVal startIndex As Integer) As String
         ' Reads four little-endian bytes, in Long since the high byte times 16777216 overflows
         ' Integer. Example: 24 08 01 00 gives 36 + 2048 + 65536 + 0 = 67620.
-        GetChunkSize = (aa(startIndex) + (256 * aa(startIndex + 1)) + (65536 * aa(startIndex + 2)) + (16777216L * aa(startIndex + 3))).ToString
+        GetChunkSize = (bytes(startIndex) + (256 * bytes(startIndex + 1)) + (65536 * bytes(startIndex + 2)) + (16777216L * bytes(startIndex + 3))).ToString
     End Function
 
-    Private Function GetShort(ByVal aa() As Byte, ByVal startIndex As Integer) As String
-        GetShort = (aa(startIndex) + (256 * aa(startIndex + 1))).ToString
+    Private Function GetShort(ByVal bytes() As Byte, ByVal startIndex As Integer) As String
+        GetShort = (bytes(startIndex) + (256 * bytes(startIndex + 1))).ToString
     End Function
 
-    Private Function GetInt(ByVal aa() As Byte, ByVal startIndex As Integer) As String
-        GetInt = (aa(startIndex) + (256 * aa(startIndex + 1)) + (65536 * aa(startIndex + 2)) + (16777216L * aa(startIndex + 3))).ToString
+    Private Function GetInt(ByVal bytes() As Byte, ByVal startIndex As Integer) As String
+        GetInt = (bytes(startIndex) + (256 * bytes(startIndex + 1)) + (65536 * bytes(startIndex + 2)) + (16777216L * bytes(startIndex + 3))).ToString
     End Function
 
     Private Sub lstFiles_MouseDoubleClick(sender As Object, e As MouseEventArgs) Handles lstFiles.MouseDoubleClick

@@ -7,8 +7,8 @@ Public Class Form1
     Private isCancelled As Boolean
     Private dirName2 As String
     Private filter2 As String
-    Private folderNames() As String = Array.Empty(Of String)()
-    Private folderNames2() As String = Array.Empty(Of String)()
+    Private filePaths() As String = Array.Empty(Of String)()
+    Private fileFolders() As String = Array.Empty(Of String)()
     '------------------------------------------------------------
     Private Sub Form1_Load(sender As System.Object, e As System.EventArgs) Handles MyBase.Load
         Me.Show()
@@ -50,8 +50,8 @@ Public Class Form1
                 lstFiles.Items.Clear()
                 ' Both arrays are emptied with the list so the 1-based mapping starts again at
                 ' index 1.
-                folderNames = Array.Empty(Of String)()
-                folderNames2 = Array.Empty(Of String)()
+                filePaths = Array.Empty(Of String)()
+                fileFolders = Array.Empty(Of String)()
                 ToolStripStatusLabel1.Text = ""
                 AxWindowsMediaPlayer1.Visible = False
                 AxWindowsMediaPlayer1.URL = ""
@@ -104,8 +104,8 @@ Public Class Form1
 
     Private Sub Button2_Click(sender As Object, e As EventArgs) Handles Button2.Click
         Dim NR As Integer = lstFiles.SelectedIndex + 1
-        If NR < 1 OrElse NR >= folderNames.Length Then Exit Sub
-        Dim filePath As String = folderNames(NR)
+        If NR < 1 OrElse NR >= filePaths.Length Then Exit Sub
+        Dim filePath As String = filePaths(NR)
         Dim bytes() As Byte = File.ReadAllBytes(filePath)
         ' The header fields read below end at byte 35.
         If bytes.Length < 36 Then Exit Sub
@@ -200,7 +200,7 @@ Public Class Form1
     Private Sub lstFiles_MouseDoubleClick(sender As Object, e As MouseEventArgs) Handles lstFiles.MouseDoubleClick
         If lstFiles.Items.Count = 0 Then Exit Sub
         If e.Button = MouseButtons.Left Then
-            Dim filePath As String = folderNames(lstFiles.SelectedIndex + 1)
+            Dim filePath As String = filePaths(lstFiles.SelectedIndex + 1)
             ' Opens the file with the shell's default program for its type.
             Process.Start(filePath)
         End If
@@ -212,8 +212,8 @@ Public Class Form1
             If idx < lstFiles.Items.Count Then
                 ' The tooltip shows the file's folder. It is set only when the text changes, so it
                 ' is not reset on every mouse move.
-                If ToolTip1.GetToolTip(lstFiles) <> folderNames2(idx + 1) Then
-                    ToolTip1.SetToolTip(lstFiles, folderNames2(idx + 1))
+                If ToolTip1.GetToolTip(lstFiles) <> fileFolders(idx + 1) Then
+                    ToolTip1.SetToolTip(lstFiles, fileFolders(idx + 1))
                 End If
             End If
         End If
@@ -243,12 +243,12 @@ Public Class Form1
     Private Sub StartProcessing()
         Dim selectedIndex As Integer = lstFiles.SelectedIndex + 1
 
-        If selectedIndex < 0 OrElse selectedIndex >= folderNames.Length Then
+        If selectedIndex < 0 OrElse selectedIndex >= filePaths.Length Then
             MessageBox.Show("Invalid selection.")
             Return
         End If
 
-        Dim selectedFilePath As String = folderNames(selectedIndex)
+        Dim selectedFilePath As String = filePaths(selectedIndex)
 
         If Not My.Computer.FileSystem.FileExists(selectedFilePath) Then
             MessageBox.Show("File Not Found: " & selectedFilePath)
@@ -288,16 +288,16 @@ Public Class Form1
             Dim i As Integer = lstFiles.Items.Count
             For Each fileName In TfileNames
                 ' Contains skips a path that is already listed, so only new paths pass.
-                If Not folderNames.Contains(fileName) Then
+                If Not filePaths.Contains(fileName) Then
                     Application.DoEvents()
                     Dim fi As New FileInfo(fileName)
-                    ' Lists are 1-based: list item k maps to folderNames(k + 1) and folderNames2(k
+                    ' Lists are 1-based: list item k maps to filePaths(k + 1) and fileFolders(k
                     ' + 1), and slot 0 stays empty. With an empty list, i = 0, so both arrays grow
                     ' to length 2 and the first name goes into index 1.
-                    Array.Resize(folderNames, i + 1 + 1)
-                    Array.Resize(folderNames2, i + 1 + 1)
-                    folderNames(i + 1) = fileName
-                    folderNames2(i + 1) = fi.DirectoryName
+                    Array.Resize(filePaths, i + 1 + 1)
+                    Array.Resize(fileFolders, i + 1 + 1)
+                    filePaths(i + 1) = fileName
+                    fileFolders(i + 1) = fi.DirectoryName
                     lstFiles.Items.Add(fi.Name)
                     i += 1
                     If isCancelled Then Exit For
